@@ -1,0 +1,75 @@
+Namespace SocketServer
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents txtAliasName As System.Windows.Forms.TextBox
+    Friend WithEvents lblSecondaryAdr As System.Windows.Forms.Label
+    Friend WithEvents txtPrimaryAdr As System.Windows.Forms.TextBox
+    Friend WithEvents lblPrimaryAdr As System.Windows.Forms.Label
+    Friend WithEvents lblAliasName As System.Windows.Forms.Label
+    Friend WithEvents comboCounters As System.Windows.Forms.ComboBox
+    Friend WithEvents boxCountersList As System.Windows.Forms.GroupBox
+    Friend WithEvents btnDeleteCounter As System.Windows.Forms.Button
+    Friend WithEvents tabCounters As System.Windows.Forms.TabPage
+    Friend WithEvents tabReadings As System.Windows.Forms.TabPage
+    Friend WithEvents tabConfig As System.Windows.Forms.TabPage
+    Friend WithEvents boxCounterSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents boxPCCom As System.Windows.Forms.GroupBox
+    Friend WithEvents comboCOMBaudRate As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCOMBaudRate As System.Windows.Forms.Label
+    Friend WithEvents lblCOMPort As System.Windows.Forms.Label
+    Friend WithEvents comboCOMPort As System.Windows.Forms.ComboBox
+    Friend WithEvents listReadCounters As System.Windows.Forms.ComboBox
+    Friend WithEvents btnReadOut As System.Windows.Forms.Button
+    Friend WithEvents lstReadings As System.Windows.Forms.ListBox
+    Friend WithEvents tabCommand As System.Windows.Forms.TabPage
+    Friend WithEvents boxMBusCommand As System.Windows.Forms.GroupBox
+    Friend WithEvents rbtnLong As System.Windows.Forms.RadioButton
+    Friend WithEvents rbtnShort As System.Windows.Forms.RadioButton
+    Friend WithEvents txtCField As System.Windows.Forms.TextBox
+    Friend WithEvents txtAField As System.Windows.Forms.TextBox
+    Friend WithEvents txtCIField As System.Windows.Forms.TextBox
+    Friend WithEvents lblCField As System.Windows.Forms.Label
+    Friend WithEvents lblAField As System.Windows.Forms.Label
+    Friend WithEvents btnSendGenericCmd As System.Windows.Forms.Button
+    Friend WithEvents lblCIField As System.Windows.Forms.Label
+    Friend WithEvents rbtnControl As System.Windows.Forms.RadioButton
+    Friend WithEvents listCmdCounters As System.Windows.Forms.ComboBox
+    Friend WithEvents txtDataField As System.Windows.Forms.TextBox
+    Friend WithEvents lblDataField As System.Windows.Forms.Label
+    Friend WithEvents boxManagement As System.Windows.Forms.GroupBox
+    Friend WithEvents btnNewCounter As System.Windows.Forms.Button
+    Friend WithEvents btnChangeCounter As System.Windows.Forms.Button
+    Friend WithEvents listConfigCounters As System.Windows.Forms.ComboBox
+    Friend WithEvents txtCfgPrimaryAdr As System.Windows.Forms.TextBox
+    Friend WithEvents btnSendCfgCmd As System.Windows.Forms.Button
+    Friend WithEvents lblSetPrimaryAdr As System.Windows.Forms.RadioButton
+    Friend WithEvents lblSetSecondaryAdr As System.Windows.Forms.RadioButton
+    Friend WithEvents lblSetBaudRate As System.Windows.Forms.RadioButton
+    Friend WithEvents lblSetDateTime As System.Windows.Forms.RadioButton
+    Friend WithEvents lblSetManufacturer As System.Windows.Forms.RadioButton
+    Friend WithEvents txtCfgS1Adr As System.Windows.Forms.TextBox
+    Friend WithEvents listCfgBaudRate As System.Windows.Forms.ComboBox
+    Friend WithEvents pickerCfgDateTime As System.Windows.Forms.DateTimePicker
+    Friend WithEvents txtCfgManufacturer As System.Windows.Forms.TextBox
+    Friend WithEvents lblCurSecondaryAdr As System.Windows.Forms.Label
+    Friend WithEvents lblCurPrimaryAdr As System.Windows.Forms.Label
+    Friend WithEvents lblCfgCurInfo As System.Windows.Forms.Label
+    Friend WithEvents lblDetails As System.Windows.Forms.Label
+    Friend WithEvents lblReadPrimaryAdr As System.Windows.Forms.Label
+    Friend WithEvents lblReadSecondaryAdr As System.Windows.Forms.Label
+    Friend WithEvents lblManuf As System.Windows.Forms.Label
+    Friend WithEvents lblMedium As System.Windows.Forms.Label
+    Friend WithEvents lblVersion As System.Windows.Forms.Label
+    Friend WithEvents lblStatus As System.Windows.Forms.Label
+    Friend WithEvents lblMediumValue As System.Windows.Forms.Label
+    Friend WithEvents lblManufValue As System.Windows.Forms.Label
+    Friend WithEvents lblVersionValue As System.Windows.Forms.Label
+    Friend WithEvents lblStatusValue As System.Windows.Forms.Label
+    Friend WithEvents btnStoreManufacturer As System.Windows.Forms.Button
+    Friend WithEvents lblRepeat As System.Windows.Forms.Label
+    Friend WithEvents chkRepeat As System.Windows.Forms.CheckBox
+    Friend WithEvents lblEvery As System.Windows.Forms.Label
+    Friend WithEvents txtEvery As System.Windows.Forms.TextBox
+End Class
+End Namespace
