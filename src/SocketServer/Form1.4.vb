@@ -587,5 +587,57 @@ Partial Public Class Form1
         End If
     End Sub
 
+    ''' <summary>
+    ''' Without chkEnable storage is active at once; with it the storage timer waits for the start
+    ''' time, and ReadOneShot ends storage at the stop time.
+    ''' </summary>
+    Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
+        If chkEnable.Checked = True Then
+            bStorageWithTimer = True
+            myStorageTimer.Enabled = True
+            ' A start time already past makes storage active now, not at the next tick
+            StorageTimeout(Nothing, Nothing)
+        Else
+            bStorageActive = True
+        End If
+        btnStart.Enabled = False
+        btnStop.Enabled = True
+        chkEnable.Enabled = False
+        lblStorageState.Text = myMsg.sStorageActive
+    End Sub
+
+    Private Sub btnStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStop.Click
+        myStorageTimer.Enabled = False
+        bStorageActive = False
+        bStorageWithTimer = False
+        btnStart.Enabled = True
+        btnStop.Enabled = False
+        chkEnable.Enabled = True
+        lblStorageState.Text = myMsg.sStorageInactive
+    End Sub
+
+    ''' <summary>
+    ''' Runs on a thread-pool thread every minute while storage waits for its start time.
+    ''' </summary>
+    Private Sub StorageTimeout(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
+        If DateDiff(DateInterval.Second, pickerStartTime.Value, Now) >= 0 Then
+            myStorageTimer.Enabled = False
+            bStorageActive = True
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Appends the date, the time and the values of one reading to the counter's CSV file in the
+    ''' data folder; a new file first gets the header of the reading's profile.
+    ''' </summary>
+    Private Sub StoreCsv(ByVal sValues As String, ByVal sAlias As String)
+        Dim sFile As String = PathXml & "\" & sAlias & ".csv"
+
+        If Not IO.File.Exists(sFile) Then
+            IO.File.AppendAllText(sFile, sStorageHeaders(myMBus.CounterType) & vbCrLf)
+        End If
+        IO.File.AppendAllText(sFile, Now.ToShortDateString() & ";" & Now.ToLongTimeString() & ";" & sValues & vbCrLf)
+    End Sub
+
 End Class
 End Namespace
