@@ -33,7 +33,8 @@ Public Class Rs232
     ' Bytes of the last Read
     Public InputStream As Byte()
 
-    Private mDevice As FileStream
+    ' Separate streams: a read-write FileStream of Mono writes its read buffer back out
+    Private mDeviceIn, mDeviceOut As FileStream
 
     Public Sub Open()
         Dim sDevice As String = "COM" & Port
@@ -46,16 +47,18 @@ Public Class Rs232
         If myStty.ExitCode <> 0 Then
             Throw New IOException("Cannot set the line of " & sDevice)
         End If
-        mDevice = New FileStream(sDevice, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+        mDeviceIn = New FileStream(sDevice, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+        mDeviceOut = New FileStream(sDevice, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
     End Sub
 
     Public Sub Close()
-        mDevice.Close()
+        mDeviceIn.Close()
+        mDeviceOut.Close()
     End Sub
 
     Public Sub Write(ByVal baBuffer As Byte())
-        mDevice.Write(baBuffer, 0, baBuffer.Length)
-        mDevice.Flush()
+        mDeviceOut.Write(baBuffer, 0, baBuffer.Length)
+        mDeviceOut.Flush()
     End Sub
 
     ' Waits at most Timeout ms for a reply and reads until the line goes quiet; returns the count
@@ -65,7 +68,7 @@ Public Class Rs232
         Dim dEnd As Date = Now.AddMilliseconds(Timeout)
 
         Do
-            nGot = mDevice.Read(baBuffer, nRead, nBytes - nRead)
+            nGot = mDeviceIn.Read(baBuffer, nRead, nBytes - nRead)
             nRead += nGot
         Loop While nRead < nBytes And (nGot > 0 Or (nRead = 0 And Now < dEnd))
 
@@ -78,7 +81,7 @@ Public Class Rs232
         Dim baBuffer(255) As Byte
         ' Writes are not buffered, so only unread input is dropped
         If (nMode And PurgeBuffers.RXClear) <> 0 Then
-            While mDevice.Read(baBuffer, 0, baBuffer.Length) > 0
+            While mDeviceIn.Read(baBuffer, 0, baBuffer.Length) > 0
             End While
         End If
     End Sub
