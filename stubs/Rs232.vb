@@ -38,18 +38,23 @@ Public Class Rs232
 
     Public Sub Open()
         Dim sDevice As String = "COM" & Port
-        Dim sParity As String = IIf(Parity = DataParity.Parity_Even, "parenb -parodd", "-parenb")
+
         ' "min 0 time 1": a read returns after a tenth of a second without a byte
-        Dim myStty As Process = Process.Start(New ProcessStartInfo("stty", _
-            "-F " & sDevice & " " & BaudRate & " cs" & DataBit & " " & sParity & " -cstopb raw -echo min 0 time 1") _
-            With {.UseShellExecute = False})
-        myStty.WaitForExit()
-        If myStty.ExitCode <> 0 Then
+        If Stty(sDevice & " " & BaudRate & " cs" & DataBit & " -cstopb raw -echo min 0 time 1") <> 0 Then
             Throw New IOException("Cannot set the line of " & sDevice)
         End If
+        ' A pseudo-terminal carries no parity bit and refuses the setting; a serial device takes it
+        Stty(sDevice & IIf(Parity = DataParity.Parity_Even, " parenb -parodd", " -parenb"))
         mDeviceIn = New FileStream(sDevice, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         mDeviceOut = New FileStream(sDevice, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
     End Sub
+
+    Private Function Stty(ByVal sSettings As String) As Integer
+        Dim myStty As Process = Process.Start(New ProcessStartInfo("stty", "-F " & sSettings) _
+            With {.UseShellExecute = False, .RedirectStandardError = True})
+        myStty.WaitForExit()
+        Return myStty.ExitCode
+    End Function
 
     Public Sub Close()
         mDeviceIn.Close()
