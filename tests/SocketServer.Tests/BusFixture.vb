@@ -59,7 +59,8 @@ Public Class BusFixture
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each myProcess As Process In myProcesses
+        ' The stand-in first: it ends by itself once socat is gone
+        For Each myProcess As Process In Enumerable.Reverse(myProcesses)
             myProcess.Kill()
             myProcess.WaitForExit()
         Next
@@ -127,21 +128,24 @@ Public Class BusFixture
         End SyncLock
     End Function
 
-    ' Answers every message box, so that none waits for a click
+    ' Answers every message box, and the folder dialog with OK, so that none waits for a click
     Private Sub WatchMessageBoxes()
         Dim myTextField As FieldInfo = GetType(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic) _
             .GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim myAnswered As New List(Of Form)
         Do
-            For Each myBox As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                If myBox.GetType().DeclaringType Is GetType(MessageBox) AndAlso myBox.IsHandleCreated AndAlso myBox.Tag Is Nothing Then
-                    Dim nResult As DialogResult = DialogResult.OK
+            Dim myOpen As List(Of Form) = Application.OpenForms.Cast(Of Form)().ToList()
+            myAnswered.RemoveAll(Function(myBox) Not myOpen.Contains(myBox))
+            For Each myBox As Form In myOpen.Where(Function(f) f.Modal And f.Visible).Except(myAnswered).ToList()
+                Dim nResult As DialogResult = DialogResult.OK
+                If myBox.GetType().DeclaringType Is GetType(MessageBox) Then
                     SyncLock myAnswers
                         If myAnswers.Count > 0 Then nResult = myAnswers.Dequeue()
                         myShown.Add(CStr(myTextField.GetValue(myBox)))
                     End SyncLock
-                    myBox.Tag = nResult
-                    myBox.BeginInvoke(New MethodInvoker(Sub() myBox.DialogResult = nResult))
                 End If
+                myAnswered.Add(myBox)
+                myBox.BeginInvoke(New MethodInvoker(Sub() myBox.DialogResult = nResult))
             Next
             Thread.Sleep(50)
         Loop

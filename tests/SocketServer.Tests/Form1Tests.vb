@@ -94,6 +94,21 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub ExportAndImportCopyTheCountersFile()
+        Dim sFolder As String = Path.Combine(myBus.Folder, "export")
+        Directory.CreateDirectory(sFolder)
+        WithForm(Sub(f)
+                     Dim myDialog As FolderBrowserDialog = GetType(SocketServer.Form1).GetProperty("FolderBrowserDialog1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
+                     myDialog.SelectedPath = sFolder
+                     Assert.Equal({"Counters file exported to:" & vbNewLine & sFolder}, myBus.Answering(Sub() BusFixture.Click(f, "btnExport")))
+                     File.WriteAllText(Path.Combine(sFolder, "counters.xml"), "<?xml version=""1.0"" encoding=""utf-8""?><counters>" & BusFixture.Counter("Hall", "003", "11223344") & "</counters>")
+                     Assert.Equal({"Counters file imported."}, myBus.Answering(Sub() BusFixture.Click(f, "btnImport")))
+                     Assert.Equal({"Hall"}, Ctl(Of ComboBox)(f, "comboCounters").Items.Cast(Of String)())
+                 End Sub)
+        Assert.Equal("003 11223344", myBus.StoredCounter("Hall"))
+    End Sub
+
+    <Fact>
     Public Sub ReadOutShowsTheMeterAndItsStatusMessages()
         WithForm(Sub(f)
                      Ctl(Of ComboBox)(f, "listReadCounters").SelectedItem = "Kitchen"
