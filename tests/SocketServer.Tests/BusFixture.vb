@@ -74,11 +74,11 @@ Public Class BusFixture
         Return myForm
     End Function
 
-    ' Writes the counters Kitchen (meter 1), Garage (meter 2) and those given, and the settings
-    ' COM1, 9600 baud, manufacturer DEF, then shows a new Form1
+    ' Writes the counters given, else Kitchen (meter 1) and Garage (meter 2), and the settings COM1,
+    ' 9600 baud, manufacturer DEF, then shows a new Form1
     Public Function LoadForm(ByVal ParamArray sCounters() As String) As SocketServer.Form1
-        File.WriteAllText(Path.Combine(DataFolder, "counters.xml"), "<?xml version=""1.0"" encoding=""utf-8""?><counters>" & _
-            Counter("Kitchen", "001", "12345678") & Counter("Garage", "002", "87654321") & String.Concat(sCounters) & "</counters>")
+        If sCounters.Length = 0 Then sCounters = {Counter("Kitchen", "001", "12345678"), Counter("Garage", "002", "87654321")}
+        File.WriteAllText(Path.Combine(DataFolder, "counters.xml"), "<?xml version=""1.0"" encoding=""utf-8""?><counters>" & String.Concat(sCounters) & "</counters>")
         File.WriteAllText(Path.Combine(DataFolder, "settings.xml"), "<?xml version=""1.0"" encoding=""utf-8""?>" & _
             "<settings><com_port>COM1</com_port><com_speed>9600</com_speed><man>DEF</man></settings>")
         Return ShowForm()
