@@ -5,8 +5,8 @@
 set -e
 root=$(cd "$(dirname "$0")/.." && pwd)
 meters=$(realpath "${1:-$root/stubs/meters.txt}")
-dotnet build -nologo -v q -clp:ErrorsOnly "$root/src/App.vbproj"
-dotnet build -nologo -v q -clp:ErrorsOnly "$root/stubs/MeterStandIn/MeterStandIn.vbproj"
+dotnet build -nologo -v q "-clp:ErrorsOnly;NoSummary" "$root/src/App.vbproj"
+dotnet build -nologo -v q "-clp:ErrorsOnly;NoSummary" "$root/stubs/MeterStandIn/MeterStandIn.vbproj"
 cd "$root/src/bin/Debug/net48"
 socat pty,raw,echo=0,link=COM1 pty,raw,echo=0,link=meter-port &
 socat_pid=$!
