@@ -147,14 +147,7 @@ Public Class UserMessages
         "Der Datenpfad in der Registry ist falsch."}
 
     Public Function GetString(ByVal nIndex As Integer) As String
-        Select Case _Language
-            Case "it-IT"
-                Return msgItaArray(nIndex)
-            Case "de-DE"
-                Return msgDeArray(nIndex)
-            Case Else
-                Return msgEngArray(nIndex)
-        End Select
+        Return Pick(msgEngArray(nIndex), msgItaArray(nIndex), msgDeArray(nIndex))
     End Function
 
     ' Picks the text of the current language
