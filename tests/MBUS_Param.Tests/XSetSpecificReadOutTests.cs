@@ -38,6 +38,9 @@ public class XSetSpecificReadOutTests : IDisposable
 	[InlineData(new[] { 0, 1, 12, 22 }, "21 01 08 20 00 00")]
 	// Present reactive power L1 unticks apparent power L1, so block 3 holds present power
 	[InlineData(new[] { 37, 43 }, "04 00 00 10 00 00")]
+	// Active export T1 L1, blind export T1 L1 and apparent power L1: blind export keeps block 3,
+	// so apparent power is unticked
+	[InlineData(new[] { 9, 25, 43 }, "44 00 01 01 00 00")]
 	public void ActionBuildsTheSelectionFromTheSavedTicks(int[] ticked, string bytes)
 	{
 		File.WriteAllLines("specificReadout.dav", Ticks(ticked));

@@ -838,11 +838,12 @@ namespace MBUS_Param.GUI
 			}
 
 			// With both export groups, block 2 is wirk export and block 3 is blind export, so
-			// current power has no block left.
+			// current power and apparent power have no block left.
 			if(getChecked(typeEnum.BLIND_EXPORT) && getChecked(typeEnum.WIRK_EXPORT))
 			{
 				disableCheckboxType(typeEnum.AKTULLE_BLIND);
 				disableCheckboxType(typeEnum.AKTUELLE_WIRK_BLIND);
+				disableCheckboxType(typeEnum.AKTUELLE_SCHEIN);
 			}
 			// Current power takes block 3, so only one export group can use block 2.
 			if(getChecked(typeEnum.BLIND_EXPORT))
