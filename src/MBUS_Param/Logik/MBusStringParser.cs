@@ -348,10 +348,10 @@ namespace MBUS_Param.Logik
         /// </summary>
         public bool ParseString(string sString)
         {
-            if (sString.Length < 18) return false;
+            if (sString.Length < 19) return false;
 
             // Fix header
-            if (sString[0] != 0x68 && sString[3] != 0x68) return false;
+            if (sString[0] != 0x68 || sString[3] != 0x68) return false;
 
             // Länge Telegramm
             this.TelegramLength = sString[1];
@@ -456,7 +456,7 @@ namespace MBUS_Param.Logik
         {
             string[][] ret = new string[6][];
 
-            if (sData.Length < iPosition + 8)
+            if (sData.Length < iPosition + 9)
                 return new string[0][];
 
 
@@ -520,7 +520,7 @@ namespace MBUS_Param.Logik
 
             PHASE_ENUM currentPhase = PHASE_ENUM.INVALID;
    
-            if (sData.Length < iPosition + 8)
+            if (sData.Length < iPosition + 9)
                 return new string[0][];
 
             string val;
@@ -607,7 +607,7 @@ namespace MBUS_Param.Logik
 
             PHASE_ENUM currentPhase = PHASE_ENUM.INVALID;
 
-            if (sData.Length < iPosition + 8)
+            if (sData.Length < iPosition + 9)
                 return new string[0][];
 
             string val;
@@ -685,7 +685,7 @@ namespace MBUS_Param.Logik
         {
             string[][] ret = new string[1][];
 
-            if (sData.Length < iPosition + 6)
+            if (sData.Length < iPosition + 7)
                 return new string[0][];
 
             string val;
@@ -733,7 +733,7 @@ namespace MBUS_Param.Logik
         {
             string[][] ret = new string[1][];
 
-            if (sData.Length < iPosition + 6)
+            if (sData.Length < iPosition + 7)
                 return new string[0][];
 
             string val;
@@ -1001,7 +1001,7 @@ namespace MBUS_Param.Logik
 
             PHASE_ENUM currentPhase = PHASE_ENUM.INVALID;
 
-            if (sData.Length < iPosition + 7)
+            if (sData.Length < iPosition + 8)
                 return new string[0][];
 
             string val;
@@ -1058,7 +1058,7 @@ namespace MBUS_Param.Logik
         {
             string[][] ret = new string[1][];
 
-            if (sData.Length < iPosition + 5)
+            if (sData.Length < iPosition + 6)
                 return new string[0][];
 
             long value = sData[iPosition + 2];
@@ -1170,8 +1170,8 @@ namespace MBUS_Param.Logik
             return ret;
         }
         /// <summary>
-        /// Apparent power. A '+' at +3 selects total, with the value at +4..+7. Otherwise the phase
-        /// code is read at +4 while the value is read at +6..+9, ten bytes in total.
+        /// Apparent power. A '+' at +3 selects total, with the value at +4..+7. Otherwise, as for
+        /// reactive power, the phase code is at +5 and the value at +6..+9, ten bytes in total.
         /// </summary>
         public string[][] AktuelleScheinLeistungPhase_L1_L2_L3_Total(string sData)
         {
@@ -1197,7 +1197,7 @@ namespace MBUS_Param.Logik
             }
             else
             {
-                switch (sData[iPosition + 4])
+                switch (sData[iPosition + 5])
                 {
                     case (char)PHASE.L1:
                         phase = "L1";
@@ -1226,7 +1226,7 @@ namespace MBUS_Param.Logik
             dValue /= 1000.0;
             ret[0] = new string[2];
             ret[0][0] = Language.getText((int)User.UserLanguage.strAktuelleScheinleistung) + " " + phase;
-            ret[0][1] = "" + string.Format("{0:0.000}", Math.Round(dValue, 3)) + " kvar";
+            ret[0][1] = "" + string.Format("{0:0.000}", Math.Round(dValue, 3)) + " kVA";
             val = "" + string.Format("{0:0.000}", Math.Round(dValue, 3));
 
             switch (currentPhase)
@@ -1258,7 +1258,7 @@ namespace MBUS_Param.Logik
 
             PHASE_ENUM currentPhase = PHASE_ENUM.INVALID;
 
-            if (sData.Length < iPosition + 6)
+            if (sData.Length < iPosition + 7)
                 return new string[0][];
 
             string val;
@@ -1337,7 +1337,7 @@ namespace MBUS_Param.Logik
         {
             string[][] ret = new string[1][];
 
-            if (sData.Length < iPosition + 4)
+            if (sData.Length < iPosition + 5)
                 return new string[0][];
 
             long value = sData[iPosition + 3];
@@ -1364,7 +1364,7 @@ namespace MBUS_Param.Logik
 
             PHASE_ENUM currentPhase = PHASE_ENUM.INVALID;
 
-            if (sData.Length < iPosition + 7)
+            if (sData.Length < iPosition + 8)
                 return new string[0][];
 
             string val;
@@ -1420,7 +1420,7 @@ namespace MBUS_Param.Logik
         {
             string[][] ret = new string[1][];
 
-            if (sData.Length < iPosition + 5)
+            if (sData.Length < iPosition + 6)
                 return new string[0][];
 
             long value = sData[iPosition + 3];
@@ -1447,7 +1447,7 @@ namespace MBUS_Param.Logik
             string[][] ret = new string[1][];
             PHASE_ENUM currentPhase = PHASE_ENUM.INVALID;
 
-            if (sData.Length < iPosition + 5)
+            if (sData.Length < iPosition + 6)
                 return new string[0][];
 
             string phase = "";
@@ -1522,7 +1522,7 @@ namespace MBUS_Param.Logik
         {
             string[][] ret = new string[1][];
 
-            if (sData.Length < iPosition + 4)
+            if (sData.Length < iPosition + 5)
                 return new string[0][];
 
             string val;
@@ -1611,7 +1611,7 @@ namespace MBUS_Param.Logik
         {
             string[][] ret = new string[1][];
 
-            if (sData.Length < iPosition + 5)
+            if (sData.Length < iPosition + 6)
                 return new string[0][];
 
             long value = sData[iPosition + 2];
