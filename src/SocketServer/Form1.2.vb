@@ -245,6 +245,8 @@ Partial Public Class Form1
         myReadingTimer = New System.Timers.Timer(10000)    ' Dieci secondi
         AddHandler myReadingTimer.Elapsed, AddressOf ReadingTimeout
         myReadingTimer.AutoReset = False
+        ' Each reading fills the controls, so it runs on the window's thread
+        myReadingTimer.SynchronizingObject = Me
         AddHandler myMBus.MsgReceived, AddressOf MsgReceived
         AddHandler myMBus.MsgSent, AddressOf MsgSent
         AddHandler myMBus.MsgDiagnostic, AddressOf UpdateStatus
@@ -608,6 +610,11 @@ Partial Public Class Form1
 
     Private Sub UpdateStatus(ByVal t As String)
 
+        ' A search sends its frames from its own thread; the list is filled on the window's thread
+        If lstStatus.InvokeRequired Then
+            lstStatus.Invoke(New StatusInvoker(AddressOf UpdateStatus), t)
+            Exit Sub
+        End If
         lstStatus.Items.Add(t)
         ' Selecting the newest entry keeps the status list scrolled to the bottom.
         lstStatus.SetSelected(lstStatus.Items.Count - 1, True)

@@ -51,7 +51,8 @@ Namespace SocketServer
             txtSearchAlias.Enabled = False
             btnAddFoundCounter.Enabled = False
 
-            tSearch = New Threading.Thread(AddressOf SearchingThread)
+            ' In the background, so that closing the window ends a search under way
+            tSearch = New Threading.Thread(AddressOf SearchingThread) With {.IsBackground = True}
             tSearch.Start()
         End Sub
 
@@ -119,6 +120,7 @@ Namespace SocketServer
         ''' on a stop request.
         ''' </summary>
         Private Sub SearchingThread()
+            Dim bAnswered As Boolean
 
             bInSearchThread = True
             Try
@@ -128,51 +130,62 @@ Namespace SocketServer
                     ' The address sent is the three-digit label text, not nSearchAdr, so the label
                     ' must be updated together with the counter.
                     If myMBus.SND_NKE(lblSearchAdr.Text) = True Then
-                        If myMBus.REQ_UD2(lblSearchAdr.Text) = True Then
-                            lblSearchSecondaryAdr.Text = myMBus.GetSecondaryAddress
-                            MsgBox(myMsg.GetString(26), MsgBoxStyle.Information)
-                            txtSearchAlias.Enabled = True
-                            btnAddFoundCounter.Enabled = True
-                        Else
-                            MsgBox(myMBus.ReadErrorMessage, MsgBoxStyle.Information)
-                        End If
-                        If nSearchAdr = 255 Then nSearchAdr = 0
+                        bAnswered = myMBus.REQ_UD2(lblSearchAdr.Text)
+                        ' The controls belong to the window's thread, so they are set there
+                        Invoke(New ConnectInvoker(Sub()
+                                                      If bAnswered = True Then
+                                                          lblSearchSecondaryAdr.Text = myMBus.GetSecondaryAddress
+                                                          MsgBox(myMsg.GetString(26), MsgBoxStyle.Information)
+                                                          txtSearchAlias.Enabled = True
+                                                          btnAddFoundCounter.Enabled = True
+                                                      Else
+                                                          MsgBox(myMBus.ReadErrorMessage, MsgBoxStyle.Information)
+                                                      End If
+                                                      If nSearchAdr = 255 Then nSearchAdr = 0
 
-                        btnStartSearch.Enabled = True
-                        btnStartSearch.Text = myMsg.btnContinue
-                        bInSearchThread = False
-                        btnStopSearch.Enabled = True
+                                                      btnStartSearch.Enabled = True
+                                                      btnStartSearch.Text = myMsg.btnContinue
+                                                      bInSearchThread = False
+                                                      btnStopSearch.Enabled = True
+                                                  End Sub))
                         Exit Sub
                     Else
-                        If nSearchAdr = 255 Then
-                            bInSearchThread = False
-                            btnStartSearch.Enabled = True
-                            If btnStartSearch.Text = myMsg.btnStart Then
-                                nSearchAdr = 0
-                                btnStopSearch.Enabled = False
-                                lblSearchAdr.Text = "000"
-                                lblSearchSecondaryAdr.Text = "*"
-                                txtSearchAlias.Text = ""
-                            Else
-                                ' A stop during a continued session keeps the position: nSearchAdr
-                                ' goes back to the last polled address, so the next Continue
-                                ' (which adds one) resumes right after it.
-                                nSearchAdr = CInt(lblSearchAdr.Text)
-                                btnStopSearch.Enabled = True
-                            End If
-                            Exit Sub
-                        Else
-                            nSearchAdr += 1
-                            lblSearchAdr.Text = Format(nSearchAdr, "000")
-                        End If
+                        ' On the window's thread a Stop click can't fall between the check of
+                        ' nSearchAdr and its increment
+                        Invoke(New ConnectInvoker(Sub()
+                                                      If nSearchAdr = 255 Then
+                                                          bInSearchThread = False
+                                                          btnStartSearch.Enabled = True
+                                                          If btnStartSearch.Text = myMsg.btnStart Then
+                                                              nSearchAdr = 0
+                                                              btnStopSearch.Enabled = False
+                                                              lblSearchAdr.Text = "000"
+                                                              lblSearchSecondaryAdr.Text = "*"
+                                                              txtSearchAlias.Text = ""
+                                                          Else
+                                                              ' A stop during a continued session keeps the
+                                                              ' position: nSearchAdr goes back to the last
+                                                              ' polled address, so the next Continue (which
+                                                              ' adds one) resumes right after it.
+                                                              nSearchAdr = CInt(lblSearchAdr.Text)
+                                                              btnStopSearch.Enabled = True
+                                                          End If
+                                                      Else
+                                                          nSearchAdr += 1
+                                                          lblSearchAdr.Text = Format(nSearchAdr, "000")
+                                                      End If
+                                                  End Sub))
+                        If bInSearchThread = False Then Exit Sub
                     End If
                 End While
             Catch ex As Exception
+                ' Closing the window ends the search too, with nothing to show
+                If Not IsDisposed Then MsgBox(ex.Message, MsgBoxStyle.Critical)
             End Try
-            ' Reached after address 250 gave no answer, or after any exception in the loop, which
-            ' is swallowed; start is re-enabled either way.
+            ' Reached after address 250 gave no answer, or after an error in the loop, which is
+            ' shown; start is re-enabled either way.
             bInSearchThread = False
-            btnStartSearch.Enabled = True
+            If Not IsDisposed Then Invoke(New ConnectInvoker(Sub() btnStartSearch.Enabled = True))
         End Sub
 
         ''' <summary>

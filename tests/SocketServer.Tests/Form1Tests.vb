@@ -130,6 +130,8 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub SearchFindsTheMetersOneByOne()
+        ' The search thread leaves the controls to the window's thread
+        Control.CheckForIllegalCrossThreadCalls = True
         WithForm(Sub(f)
                      Dim myStart As Button = Ctl(Of Button)(f, "btnStartSearch")
                      ' The search thread stops at each meter that answers
@@ -155,6 +157,7 @@ Public Class Form1Tests
                      BusFixture.Click(f, "btnStopSearch")
                      Assert.Equal("Start", myStart.Text)
                  End Sub, BusFixture.Counter("Garage", "002", "87654321"))
+        Control.CheckForIllegalCrossThreadCalls = False
     End Sub
 
     <Fact>
