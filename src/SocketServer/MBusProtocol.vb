@@ -516,8 +516,8 @@ Public Class MBusProtocol
         Dim nValue As Integer
         Dim sDump As String
 
-        For nA = 0 To _RecordCount
-            sDump = "DIF  "
+        For nA = 0 To _RecordCount - 1
+            sDump = sDump & "DIF  "
             ' Each byte is printed as two hex digits, e.g. 5 → "05".
             sDump = sDump & IIf(dif_array(nA).ToString("X").Length = 1, "0", "") & dif_array(nA).ToString("X") & Chr(9)
             sDump = sDump & "DIFE "
@@ -640,7 +640,7 @@ Public Class MBusProtocol
 
     Public Function GetUnit(ByVal nIndex As Integer) As String
 
-        If nIndex <= _RecordCount Then
+        If nIndex < _RecordCount Then
             ' Bit 7 is the extension flag, so the mask leaves the 7-bit VIF code.
             Select Case vif_array(nIndex) And VIF_MANUFACTURER_SPECIFIC
                 Case VIF_PLANE_TEXT
@@ -670,7 +670,7 @@ Public Class MBusProtocol
         Dim sBuffer(8) As String
         Dim nScale As Integer
 
-        If nIndex <= _RecordCount Then
+        If nIndex < _RecordCount Then
             ' VIF 109 (&H6D) marks a type F date/time, the same VIF that SetDateAndTime writes.
             If (vif_array(nIndex) = 109) Then 'time point
                 Return ConvertDateTime(data_array(nIndex, 0), data_array(nIndex, 1), data_array(nIndex, 2), data_array(nIndex, 3))
@@ -1550,7 +1550,8 @@ Public Class MBusProtocol
                                 'BCDi
                                 nValue = nValue - 8
                             Case &HD
-                                nValue = myBuffer(i)
+                                ' The length byte is stored too, ahead of its data bytes
+                                nValue = myBuffer(i) + 1
                             Case Else
                                 SetErrorMessage(ErrCodes.DATA_TYPE_NOT_SUPPORTED)
                                 Return ParsingCodes.PARSE_ERROR

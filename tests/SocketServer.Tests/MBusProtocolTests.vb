@@ -46,6 +46,7 @@ Public Class MBusProtocolTests
         Assert.Equal(9, myMBus.RecordCount)
         Assert.Equal({"12.345", "1.234", "1.000", "230.500", "5.000", "0.95", "50.000", "1", "0"}, _
             Enumerable.Range(0, 9).Select(Function(i) myMBus.GetValue(i)))
+        Assert.Equal(9, myMBus.DumpVarDBlockArray().Split(Chr(13)).Count(Function(r) r.StartsWith("DIF")))
     End Sub
 
     <Fact>
@@ -81,6 +82,11 @@ Public Class MBusProtocolTests
         Assert.True(myMBus.REQ_UD2(9))
         myAnswer.Wait()
         Assert.Equal({"-0.01", "0.000", "15/06/2023 12:30", "254", "33"}, Enumerable.Range(0, 5).Select(Function(i) myMBus.GetValue(i)))
+        ' Variable length: its length byte, then bytes 49 and 50; the records after it keep their place
+        myAnswer = AnswerOnTestPort(Reply(9, &H72, {1, &HFF, 1, &HF6, &HD, &H78, 2, 49, 50, 4, &H6D, 30, 12, &HEF, &H26, 1, &HFF, 3, &HFE, 1, &HFF, 4, &H21}))
+        Assert.True(myMBus.REQ_UD2(9))
+        myAnswer.Wait()
+        Assert.Equal({"4950", "15/06/2023 12:30", "254", "33"}, Enumerable.Range(1, 4).Select(Function(i) myMBus.GetValue(i)))
     End Sub
 
 End Class
