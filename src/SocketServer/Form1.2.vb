@@ -399,9 +399,9 @@ Partial Public Class Form1
         Dim xmlRoot As System.Xml.XmlNode = xmlDoc.DocumentElement
 
         Try
-            comboCOMPort.Text = xmlRoot.Item("com_port").InnerXml
-            comboCOMBaudRate.Text = xmlRoot.Item("com_speed").InnerXml
-            sManufacturer = xmlRoot.Item("man").InnerXml
+            comboCOMPort.Text = xmlRoot.Item("com_port").InnerText
+            comboCOMBaudRate.Text = xmlRoot.Item("com_speed").InnerText
+            sManufacturer = xmlRoot.Item("man").InnerText
         Catch
             comboCOMPort.Text = "COM1"
             comboCOMBaudRate.Text = "2400"
@@ -429,17 +429,16 @@ Partial Public Class Form1
 
             ' Aggiungo la porta COM
             xmlElement = xmlDoc.CreateElement("com_port")
-            ' InnerXml parses the text as markup, so a value containing "<" or "&" can throw. The
-            ' Catch turns that into a False return.
-            xmlElement.InnerXml = comboCOMPort.Text
+            ' InnerText escapes "<" and "&", so any text is kept as it is.
+            xmlElement.InnerText = comboCOMPort.Text
             xmlDoc.DocumentElement.AppendChild(xmlElement)
 
             xmlElement = xmlDoc.CreateElement("com_speed")
-            xmlElement.InnerXml = comboCOMBaudRate.Text
+            xmlElement.InnerText = comboCOMBaudRate.Text
             xmlDoc.DocumentElement.AppendChild(xmlElement)
 
             xmlElement = xmlDoc.CreateElement("man")
-            xmlElement.InnerXml = sManufacturer ' MODIFICARE SE INTRODOTTO NUOVO FILTRO! NUMBER 8
+            xmlElement.InnerText = sManufacturer ' MODIFICARE SE INTRODOTTO NUOVO FILTRO! NUMBER 8
             xmlDoc.DocumentElement.AppendChild(xmlElement)
 
             ' Save data to Xml

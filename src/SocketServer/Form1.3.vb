@@ -287,7 +287,7 @@ Namespace SocketServer
                         If nAction = 1 And sPrimary = "" Then
                             xElement.InnerXml = "-"
                         Else
-                            xElement.InnerXml = sPrimary
+                            xElement.InnerText = sPrimary
                         End If
                         xmlelem.AppendChild(xElement)
 
