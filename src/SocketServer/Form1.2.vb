@@ -746,9 +746,20 @@ Partial Public Class Form1
 
         ' Salva il file
         sPath = FolderBrowserDialog1.SelectedPath
-        ' Only a file named counters.xml in the chosen folder is imported. It replaces the current
-        ' list before FillInCounterLists parses it.
+        ' Only a file named counters.xml in the chosen folder is imported. FillInCounterLists
+        ' reads it first, and it replaces the current list only when it could be read.
         If File.Exists(sPath & "\counters.xml") Then
+            Dim sWorkingXml As String = CountersXml
+            CountersXml = sPath & "\counters.xml"
+            Try
+                FillInCounterLists()
+            Catch
+                MsgBox(myMsg.GetString(24), MsgBoxStyle.Critical)
+                CountersXml = sWorkingXml
+                FillInCounterLists()
+                Exit Sub
+            End Try
+            CountersXml = sWorkingXml
             System.IO.File.Copy(sPath & "\counters.xml", CountersXml, True)
             ' Normal attributes keep the working file writable for later updates.
             System.IO.File.SetAttributes(CountersXml, IO.FileAttributes.Normal)

@@ -32,6 +32,11 @@ Partial Public Class Form1
                     Exit Sub
                 End If
             Next
+            ' An empty box, or a number past a byte, is no address either
+            If txtCfgPrimaryAdr.Text = "" Or Val(txtCfgPrimaryAdr.Text) > 255 Then
+                MsgBox(myMsg.GetString(4), MsgBoxStyle.Critical + MsgBoxStyle.OKOnly)
+                Exit Sub
+            End If
             ' check secondary address
             If CheckSecAdrField(lblCurSecondaryAdr.Text) = False Then
                 MsgBox(myMsg.GetString(3), MsgBoxStyle.Critical + MsgBoxStyle.OKOnly)
@@ -452,9 +457,13 @@ Partial Public Class Form1
             ' Send Generic M-Bus command data field 
             myDataChar = txtDataField.Text.Split(CChar(" "))
             ' The array gets one element per token; a double space yields an empty token, which
-            ' Val("&H") turns into 0.
+            ' Val("&H") turns into 0. Any other token is one byte of one or two hex digits.
             ReDim myDataField(myDataChar.Length - 1)
             For i = 0 To myDataChar.Length - 1
+                If myDataChar(i).Length > 2 Or (myDataChar(i) <> "" And CheckHexField(myDataChar(i)) = False) Then
+                    MsgBox(myMsg.GetString(23), MsgBoxStyle.Critical + MsgBoxStyle.OKOnly)
+                    Exit Sub
+                End If
                 myDataField(i) = CByte(Val("&H" & myDataChar.GetValue(i)))
             Next
             bReturn = myMBus.SendGenericFrame(CByte(Val("&H" & txtCField.Text)), CByte(Val("&H" & txtAField.Text)), CByte(Val("&H" & txtCIField.Text)), myDataField)

@@ -24,7 +24,7 @@ Public Class UserMessages
     Public sSelect, sStorageInactive, sStorageActive As String
 
     ''' <summary>
-    ''' Messages by number, in the same order in the three arrays; 0 and 23–25 are not used.
+    ''' Messages by number, in the same order in the three arrays; 0 and 25 are not used.
     ''' </summary>
     Private msgEngArray() As String = { _
         "", _
@@ -50,7 +50,9 @@ Public Class UserMessages
         "Invalid repeat interval: enter 1 to 3600 seconds.", _
         "Initialise the counter (SND_NKE)?", _
         "Reset the selected energies?", _
-        "", "", "", _
+        "Invalid data field: one or two hex digits per byte.", _
+        "The counters file could not be read.", _
+        "", _
         "Counter found.", _
         "Counter added to the counter list.", _
         "This primary address is already present.", _
@@ -90,7 +92,9 @@ Public Class UserMessages
         "Intervallo di ripetizione non valido: inserire da 1 a 3600 secondi.", _
         "Inizializzare il contatore (SND_NKE)?", _
         "Azzerare le energie selezionate?", _
-        "", "", "", _
+        "Campo dati non valido: una o due cifre esadecimali per byte.", _
+        "Impossibile leggere il file dei contatori.", _
+        "", _
         "Contatore trovato.", _
         "Contatore aggiunto alla lista.", _
         "Indirizzo primario già presente.", _
@@ -130,7 +134,9 @@ Public Class UserMessages
         "Ungültiges Intervall: 1 bis 3600 Sekunden eingeben.", _
         "Zähler initialisieren (SND_NKE)?", _
         "Ausgewählte Energien zurücksetzen?", _
-        "", "", "", _
+        "Ungültiges Datenfeld: eine oder zwei Hexziffern je Byte.", _
+        "Die Zählerdatei konnte nicht gelesen werden.", _
+        "", _
         "Zähler gefunden.", _
         "Zähler zur Zählerliste hinzugefügt.", _
         "Diese Primäradresse ist bereits vorhanden.", _

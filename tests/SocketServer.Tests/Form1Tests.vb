@@ -104,6 +104,10 @@ Public Class Form1Tests
                      File.WriteAllText(Path.Combine(sFolder, "counters.xml"), "<?xml version=""1.0"" encoding=""utf-8""?><counters>" & BusFixture.Counter("Hall", "003", "11223344") & "</counters>")
                      Assert.Equal({"Counters file imported."}, myBus.Answering(Sub() BusFixture.Click(f, "btnImport")))
                      Assert.Equal({"Hall"}, Ctl(Of ComboBox)(f, "comboCounters").Items.Cast(Of String)())
+                     ' A file that can't be read leaves the list as it was
+                     File.WriteAllText(Path.Combine(sFolder, "counters.xml"), "<counters><counter/></counters>")
+                     Assert.Equal({"The counters file could not be read."}, myBus.Answering(Sub() BusFixture.Click(f, "btnImport")))
+                     Assert.Equal({"Hall"}, Ctl(Of ComboBox)(f, "comboCounters").Items.Cast(Of String)())
                  End Sub)
         Assert.Equal("003 11223344", myBus.StoredCounter("Hall"))
     End Sub
@@ -268,6 +272,7 @@ Public Class Form1Tests
                      Ctl(Of ComboBox)(f, "listConfigCounters").SelectedItem = "Garage"
                      Assert.Equal({"Invalid primary address (A field)."}, SendSetting(f, "lblSetPrimaryAdr", "txtCfgPrimaryAdr", "x5"))
                      Assert.Equal({"Invalid primary address"}, SendSetting(f, "lblSetPrimaryAdr", "txtCfgPrimaryAdr", "251"))
+                     Assert.Equal({"Invalid primary address (A field)."}, SendSetting(f, "lblSetPrimaryAdr", "txtCfgPrimaryAdr", "256"))
                      Assert.Equal({"Invalid secondary address: 8 digits are required."}, SendSetting(f, "lblSetSecondaryAdr", "txtCfgS1Adr", "8765"))
                      Assert.Equal({"Invalid manufacturer string"}, SendSetting(f, "lblSetManufacturer", "txtCfgManufacturer", "DE"))
                  End Sub)
@@ -331,6 +336,7 @@ Public Class Form1Tests
                      Assert.Equal({"Select at least one energy type."}, myBus.Answering(Sub() BusFixture.Click(f, "btnResetEnergy")))
                      Assert.Equal({"Initialise the counter (SND_NKE)?"}, myBus.Answering(Sub() BusFixture.Click(f, "btnInit"), DialogResult.Cancel))
                      For Each sField As String() In {({"rbtnLong", "40", "01", "51", "", "The data field is empty."}), _
+                                                     ({"rbtnLong", "40", "01", "51", "01 1FF", "Invalid data field: one or two hex digits per byte."}), _
                                                      ({"rbtnControl", "40", "01", "5G", "", "Invalid CI field."}), _
                                                      ({"rbtnShort", "40", "1Z", "", "", "Invalid primary address (A field)."}), _
                                                      ({"rbtnShort", "", "01", "", "", "Invalid C field."})}
