@@ -281,7 +281,7 @@ Partial Public Class Form1
         SetLabels()
 
         ' Creo le array con i nomi delle colonne per il file di testo
-        For nMedia = 0 To 7
+        For nMedia = 0 To MAX_PROFILES - 1
             ' Carica dal file la lista id-->allarme
             myMBus.SetProfile(nMedia)
             ' The quantity index restarts at 0 for each of the 8 media.
@@ -322,7 +322,7 @@ Partial Public Class Form1
 
         ' Set dei controlli
         SetRPanelControls(True)
-        SetCPanelControls(0, False, False, True, False, False)
+        SetCPanelControls(CPANEL_NEW, False, False, True, False, False)
 
     End Sub
 
@@ -643,14 +643,14 @@ Partial Public Class Form1
 
         ' MODIFICARE bnCPanelState SE INTRODOTTO NUOVO CLIENTE! NUMBER 7 (REGISTRATA DA mylanguage.xml)
         Select Case nCPanelState
-            Case 0
+            Case CPANEL_NEW
                 ' Di base uno strumento può non avere indirizzo secondario
                 If txtPrimaryAdr.Text = "" Then
-                    SetCPanelControls(2, True, True, False, True, True)
+                    SetCPanelControls(CPANEL_CHANGE, True, True, False, True, True)
                 Else
-                    SetCPanelControls(2, True, False, False, True, True)
+                    SetCPanelControls(CPANEL_CHANGE, True, False, False, True, True)
                 End If
-            Case 2
+            Case CPANEL_CHANGE
                 ' Controlli di campo
                 If txtAliasName.Text = "" Then
                     MsgBox(myMsg.GetString(11), MsgBoxStyle.Critical)
@@ -664,7 +664,7 @@ Partial Public Class Form1
                 End If
 
                 ' If the update fails, the panel is left in edit state with the fields unchanged.
-                If Not UpdateCountersXml(2, comboCounters.SelectedItem, txtAliasName.Text, txtPrimaryAdr.Text, txtS1Adr.Text) Then
+                If Not UpdateCountersXml(XML_CHANGE, comboCounters.SelectedItem, txtAliasName.Text, txtPrimaryAdr.Text, txtS1Adr.Text) Then
                     Exit Sub
                 End If
 
@@ -675,7 +675,7 @@ Partial Public Class Form1
                 CleanUpCounterPage()
                 ' Cleanup comes first, then UpdatePages with an empty secondary address clears the
                 ' other pages, and finally the lists are reloaded from the saved file.
-                SetCPanelControls(0, False, False, True, False, False)
+                SetCPanelControls(CPANEL_NEW, False, False, True, False, False)
                 ' Aggiornamento delle pagine
                 UpdatePages(comboCounters.SelectedItem, "", "")
                 ' Caricamento della lista dei contatori
@@ -688,10 +688,10 @@ Partial Public Class Form1
     ' Routine associata alla pressione del bottone Delete
     Private Sub btnDeleteCounter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDeleteCounter.Click
 
-        If nCPanelState = 0 Then
+        If nCPanelState = CPANEL_NEW Then
             If MsgBox(myMsg.GetString(14), MsgBoxStyle.OkCancel Or MsgBoxStyle.Question) = MsgBoxResult.Ok Then
                 ' Aggiornamento record in memoria
-                If Not UpdateCountersXml(0, comboCounters.SelectedItem, "", "", "") Then
+                If Not UpdateCountersXml(XML_REMOVE, comboCounters.SelectedItem, "", "", "") Then
                     Exit Sub
                 End If
                 ' Rimozione del record nella ComboBox
@@ -704,7 +704,7 @@ Partial Public Class Form1
         End If
 
         ' Set the controls
-        SetCPanelControls(0, False, False, True, False, False)
+        SetCPanelControls(CPANEL_NEW, False, False, True, False, False)
         CleanUpCounterPage()
 
     End Sub

@@ -7,8 +7,8 @@ Namespace SocketServer
         Private Sub btnNewCounter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNewCounter.Click
 
             ' The same button enters adding state on the first click and saves on the second.
-            If nCPanelState = 0 Then
-                SetCPanelControls(1, True, True, True, True, False)
+            If nCPanelState = CPANEL_NEW Then
+                SetCPanelControls(CPANEL_ADD, True, True, True, True, False)
 
                 CleanUpCounterPage()
                 txtS1Adr.Text = "00000000"
@@ -25,12 +25,12 @@ Namespace SocketServer
 
                 ' The alias is passed as both old and new name; for an add it is checked for
                 ' duplicates and then written as the ID.
-                If UpdateCountersXml(1, txtAliasName.Text, txtAliasName.Text, txtPrimaryAdr.Text, txtS1Adr.Text) = False Then Exit Sub
+                If UpdateCountersXml(XML_ADD, txtAliasName.Text, txtAliasName.Text, txtPrimaryAdr.Text, txtS1Adr.Text) = False Then Exit Sub
 
                 MsgBox(myMsg.GetString(13), MsgBoxStyle.Information)
 
                 CleanUpCounterPage()
-                SetCPanelControls(0, False, False, True, False, False)
+                SetCPanelControls(CPANEL_NEW, False, False, True, False, False)
 
                 FillInCounterLists()
             End If
@@ -79,7 +79,7 @@ Namespace SocketServer
             End If
 
             ' The primary address is stored in the three-digit form shown in the label.
-            If UpdateCountersXml(1, txtSearchAlias.Text, txtSearchAlias.Text, lblSearchAdr.Text, lblSearchSecondaryAdr.Text) = False Then Exit Sub
+            If UpdateCountersXml(XML_ADD, txtSearchAlias.Text, txtSearchAlias.Text, lblSearchAdr.Text, lblSearchSecondaryAdr.Text) = False Then Exit Sub
 
             FillInCounterLists()
 
@@ -111,7 +111,7 @@ Namespace SocketServer
                 MsgBox(myMsg.GetString(3), MsgBoxStyle.Critical)
                 CleanUpCounterPage()
             Else
-                SetCPanelControls(0, False, False, True, True, True)
+                SetCPanelControls(CPANEL_NEW, False, False, True, True, True)
             End If
         End Sub
 
@@ -189,7 +189,7 @@ Namespace SocketServer
         End Sub
 
         ''' <summary>
-        ''' nState 0 is idle, 1 adding, 2 changing; the Boolean arguments set the enabled state of
+        ''' nState is one of the CPANEL states; the Boolean arguments set the enabled state of
         ''' the alias field, the secondary address field and the three buttons, in that order.
         ''' </summary>
         Private Sub SetCPanelControls(ByVal nState As Integer, ByVal bAState As Boolean, _
@@ -206,11 +206,11 @@ Namespace SocketServer
 
             nCPanelState = nState
 
-            If nState = 1 Then                              'Adding state
+            If nState = CPANEL_ADD Then                     'Adding state
                 btnNewCounter.Text = myMsg.btnAdd
                 btnDeleteCounter.Text = myMsg.btnCancel
                 btnChangeCounter.Text = myMsg.btnChange
-            ElseIf nState = 2 Then                          'Changing state
+            ElseIf nState = CPANEL_CHANGE Then              'Changing state
                 btnNewCounter.Text = myMsg.btnAdd           'Not effective
                 btnDeleteCounter.Text = myMsg.btnCancel
                 btnChangeCounter.Text = myMsg.btnConfirm
@@ -236,10 +236,9 @@ Namespace SocketServer
                     xmldoc.Load(CountersXml)
                     xmlnode = xmldoc.DocumentElement
 
-                    ' nAction 0 removes, 1 adds, 2 changes; a change is a remove of sAlias
-                    ' followed by an insert under sNewAlias, so the changed counter moves to the
-                    ' end of the file.
-                    If nAction = 0 Or nAction = 2 Then      'Remove the node with the alias name (remove or change)
+                    ' A change is a remove of sAlias followed by an insert under sNewAlias, so
+                    ' the changed counter moves to the end of the file.
+                    If nAction = XML_REMOVE Or nAction = XML_CHANGE Then   'Remove the node with the alias name (remove or change)
                         xnode = Nothing
                         For Each xChild As Xml.XmlNode In xmlnode.ChildNodes
                             If xChild.Name = "counter" AndAlso xChild.Attributes.GetNamedItem("ID") IsNot Nothing _
@@ -253,7 +252,7 @@ Namespace SocketServer
                         xmlnode.RemoveChild(xnode)
                     End If
 
-                    If nAction = 1 Then                     'Check if the alias name or the primary address is already present
+                    If nAction = XML_ADD Then                      'Check if the alias name or the primary address is already present
                         For Each xnode In xmlnode.ChildNodes
                             ' Only the first attribute is compared; entries written here carry ID
                             ' as their only attribute.
@@ -270,7 +269,7 @@ Namespace SocketServer
                         Next
                     End If
 
-                    If nAction = 2 Or nAction = 1 Then      'insert the new node (after changing or insert operation)
+                    If nAction = XML_CHANGE Or nAction = XML_ADD Then   'insert the new node (after changing or insert operation)
 
                         xmlelem = xmldoc.CreateElement("counter")                   '<counter>
                         xmlnode.AppendChild(xmlelem)
@@ -284,7 +283,7 @@ Namespace SocketServer
                         xElement = xmldoc.CreateElement("primary_adr")          '<primary_adr>xxx</primary_adr>
                         ' Only an add stores "-" for a missing primary address; a change stores it
                         ' empty. Read-out rejects both.
-                        If nAction = 1 And sPrimary = "" Then
+                        If nAction = XML_ADD And sPrimary = "" Then
                             xElement.InnerXml = "-"
                         Else
                             xElement.InnerText = sPrimary
@@ -342,7 +341,7 @@ Namespace SocketServer
                 End If
                 ' The same button starts and stops repetition; nRPanelState 1 means a repeat is
                 ' running.
-                If nRPanelState = 0 Then
+                If nRPanelState = RPANEL_READY Then
                     SetRPanelControls(False)
                     ' The first reading is taken at once; the timer supplies only the later ones.
                     ReadOneShot()
@@ -407,7 +406,7 @@ Namespace SocketServer
             ReadOneShot()
             ' Re-armed only while the panel is still in reading state, so a stop pressed during
             ' this reading is not undone.
-            If nRPanelState = 1 Then myReadingTimer.Enabled = True
+            If nRPanelState = RPANEL_RUNNING Then myReadingTimer.Enabled = True
         End Sub
 
         Private Sub ReadOneShot()
@@ -503,11 +502,9 @@ Namespace SocketServer
                 End If
             Else
                 If chkTestMode.Checked = True Then
-                    ' ReadError 1 is counted as no answer, 2 as data link, anything else as
-                    ' others.
-                    If CDbl(myMBus.ReadError) = 1 Then
+                    If CDbl(myMBus.ReadError) = MBusProtocol.ErrCodes.NO_ANSWER Then
                         nTestNoAnswer += 1
-                    ElseIf CDbl(myMBus.ReadError) = 2 Then
+                    ElseIf CDbl(myMBus.ReadError) = MBusProtocol.ErrCodes.DATA_LINK Then
                         nTestDataLink += 1
                     Else
                         nTestOthers += 1
@@ -532,7 +529,7 @@ Namespace SocketServer
                     lblSecs.Enabled = True
                     txtEvery.Enabled = True
                 End If
-                nRPanelState = 0
+                nRPanelState = RPANEL_READY
                 btnReadOut.Text = myMsg.btnRead
                 boxCounterSettings.Enabled = True
                 boxManagement.Enabled = True
@@ -556,7 +553,7 @@ Namespace SocketServer
                 lblRepeat.Enabled = False
                 ' nRPanelState is set here, so btnReadOut_Click and ReadingTimeout depend on this
                 ' call to know whether a repeat is running.
-                nRPanelState = 1
+                nRPanelState = RPANEL_RUNNING
                 btnReadOut.Text = myMsg.btnStop
                 ' Every other panel is locked while reading so the counter lists and bus commands
                 ' cannot change mid-reading.

@@ -61,7 +61,7 @@ Partial Public Class Form1
                 UpdatePages(listConfigCounters.Text, Format(CInt(lblCurPrimaryAdr.Text), "000"), lblCurSecondaryAdr.Text)
                 ' This is reached only after the meter confirmed the change, so the stored record
                 ' follows the device.
-                UpdateCountersXml(2, listConfigCounters.Text, listConfigCounters.Text, Format(CInt(lblCurPrimaryAdr.Text), "000"), lblCurSecondaryAdr.Text)
+                UpdateCountersXml(XML_CHANGE, listConfigCounters.Text, listConfigCounters.Text, Format(CInt(lblCurPrimaryAdr.Text), "000"), lblCurSecondaryAdr.Text)
 
 
             End If
@@ -94,7 +94,7 @@ Partial Public Class Form1
                     ' The primary address is passed exactly as the label shows it, without
                     ' padding.
                     UpdatePages(listConfigCounters.Text, lblCurPrimaryAdr.Text, lblCurSecondaryAdr.Text)
-                    UpdateCountersXml(2, listConfigCounters.Text, listConfigCounters.Text, lblCurPrimaryAdr.Text, lblCurSecondaryAdr.Text)
+                    UpdateCountersXml(XML_CHANGE, listConfigCounters.Text, listConfigCounters.Text, lblCurPrimaryAdr.Text, lblCurSecondaryAdr.Text)
 
                 End If
             End If

@@ -78,7 +78,7 @@ Partial Public Class Form1
 	Private myLastStorage As DateTime
 
 	'DataBase column names, reference to hash table
-	Private sStorageHeaders(8) As String
+	Private sStorageHeaders(MAX_PROFILES) As String
 	''' <summary>
 	''' Hashtable stores keys and values as Object, so nothing is type-checked when entries are
 	''' added. Casts on read fail at run time if a wrong type was stored. A missing key returns

@@ -11,8 +11,7 @@ Public Class MBusProtocol
     Public Enum ErrCodes
         ''' <summary>
         ''' These values index errDeArray, errItArray and errEngArray, so a new code must be added
-        ''' at the same position in all three. COMPort also rewrites entry 16 (OPEN_COM_FAILED) by
-        ''' position.
+        ''' at the same position in all three. COMPort also rewrites the OPEN_COM_FAILED entry.
         ''' </summary>
         OK                              'Kein Fehler
         NO_ANSWER                       'Keine Antwort seitens Zähler
@@ -1849,8 +1848,8 @@ Public Class MBusProtocol
             _COMPort = value
             ' Only the Italian and English OPEN_COM_FAILED texts carry the port, shown one-based:
             ' value 2 gives "COM3 port opening failed!".
-            errItArray(16) = "Apertura porta COM" & CStr(value + 1) & " fallita!"
-            errEngArray(16) = "COM" & CStr(value + 1) & " port opening failed!"
+            errItArray(ErrCodes.OPEN_COM_FAILED) = "Apertura porta COM" & CStr(value + 1) & " fallita!"
+            errEngArray(ErrCodes.OPEN_COM_FAILED) = "COM" & CStr(value + 1) & " port opening failed!"
         End Set
     End Property
 
