@@ -310,11 +310,11 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' pErr has six bytes, sent unchanged as the parameter subset.
+    ''' baPayload has six bytes, sent unchanged as the parameter subset.
     ''' </summary>
     Private Sub btnParConfig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnParConfig.Click
         Dim bReturn As Boolean
-        Dim pErr(5) As Byte
+        Dim baPayload(5) As Byte
 
 
         If (lblCmdPrimaryAdr.Text = "" Or lblCmdPrimaryAdr.Text = "-") Then
@@ -335,21 +335,21 @@ Partial Public Class Form1
                 bReturn = myMBus.SetParameterAny(CByte(lblCmdPrimaryAdr.Text))
             Else
                 If rbtnParPower.Checked = True Then
-                    pErr(0) = &H2
-                    pErr(1) = &H0
-                    pErr(2) = &H0
-                    pErr(3) = &HFF
-                    pErr(4) = &HFF
-                    pErr(5) = &HFF
+                    baPayload(0) = &H2
+                    baPayload(1) = &H0
+                    baPayload(2) = &H0
+                    baPayload(3) = &HFF
+                    baPayload(4) = &HFF
+                    baPayload(5) = &HFF
                 ElseIf rbtnParEnergy.Checked = True Then
-                    pErr(0) = &H46
-                    pErr(1) = &HFF
-                    pErr(2) = &HFF
-                    pErr(3) = &HFF
-                    pErr(4) = &H80
-                    pErr(5) = &H0
+                    baPayload(0) = &H46
+                    baPayload(1) = &HFF
+                    baPayload(2) = &HFF
+                    baPayload(3) = &HFF
+                    baPayload(4) = &H80
+                    baPayload(5) = &H0
                 End If
-                bReturn = myMBus.SetParameterSubset(CByte(lblCmdPrimaryAdr.Text), pErr)
+                bReturn = myMBus.SetParameterSubset(CByte(lblCmdPrimaryAdr.Text), baPayload)
             End If
 
             ' Cursor restore
@@ -369,14 +369,14 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub btnResetEnergy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnResetEnergy.Click
         Dim bReturn As Boolean
-        Dim pErr(3) As Byte
+        Dim baPayload(3) As Byte
 
         If (lblCmdPrimaryAdr.Text = "" Or lblCmdPrimaryAdr.Text = "-") Then
             ' No primary adr
             MsgBox(myMsg.GetString(7), MsgBoxStyle.Critical + MsgBoxStyle.OKOnly)
             Exit Sub
         End If
-        ' At least one type is required, so pErr(3) is never sent as zero.
+        ' At least one type is required, so baPayload(3) is never sent as zero.
         If chkResetActiveEnergy.Checked = False And chkResetReactiveEnergy.Checked = False Then
             ' No option selected
             MsgBox(myMsg.GetString(29), MsgBoxStyle.Critical + MsgBoxStyle.OKOnly)
@@ -389,19 +389,19 @@ Partial Public Class Form1
             ' Cursor change
             Cursor.Current = Cursors.WaitCursor
             ' Build reset energy field
-            pErr(0) = &H1
-            pErr(1) = &HFF
-            pErr(2) = &H13
+            baPayload(0) = &H1
+            baPayload(1) = &HFF
+            baPayload(2) = &H13
             ' if necessary set bit 0 to 1 for Active energy 
             If chkResetActiveEnergy.Checked = True Then
-                pErr(3) = &H1
+                baPayload(3) = &H1
             End If
             ' if necessary set bit 4 to  1 for Reactive energy 
             If chkResetReactiveEnergy.Checked = True Then
                 ' Bit 0 marks active energy and bit 4 reactive energy, so both checked gives &H11.
-                pErr(3) = pErr(3) Or &H10
+                baPayload(3) = baPayload(3) Or &H10
             End If
-            bReturn = myMBus.SND_UD(CByte(lblCmdPrimaryAdr.Text), &H51, pErr)
+            bReturn = myMBus.SND_UD(CByte(lblCmdPrimaryAdr.Text), &H51, baPayload)
             If bReturn = True Then
                 MsgBox(myMsg.GetString(30), MsgBoxStyle.Information + MsgBoxStyle.OKOnly)
             Else

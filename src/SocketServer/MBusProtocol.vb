@@ -157,7 +157,7 @@ Public Class MBusProtocol
     ''' These are compared after the VIF is masked with &amp;H7F.
     ''' </summary>
     Private Const VIF_LINEAR_EXTENSION_1 As Integer = &H7B
-    Private Const VIF_PLANE_TEXT As Integer = &H7C
+    Private Const VIF_PLAIN_TEXT As Integer = &H7C
     Private Const VIF_LINEAR_EXTENSION_2 As Integer = &H7D
     Private Const VIF_READOUT_SELECTION As Integer = &H7E
     Private Const VIF_MANUFACTURER_SPECIFIC As Integer = &H7F
@@ -624,16 +624,16 @@ Public Class MBusProtocol
     End Function
 
     Public Function GetStatus() As String
-        Dim sDeStatusArray() As String = {"OK", "Application busy", "Interface application error", "Reserved", "Last"}
+        Dim sEngStatusArray() As String = {"OK", "Application busy", "Interface application error", "Reserved", "Last"}
         Dim sItStatusArray() As String = {"OK", "Applicazione occupata", "Errore nell'applicazione sull'interfaccia", "Riservato", "Last"}
 
         ' Italian is chosen by the application culture, not by Language; every other culture gets
-        ' the English texts in sDeStatusArray.
+        ' the English texts in sEngStatusArray.
         If Windows.Forms.Application.CurrentCulture.Name = "it-IT" Then
             ' Only the two low status bits are used, so "Last" is never returned.
             Return sItStatusArray(fdh_Status And 3)
         Else
-            Return sDeStatusArray(fdh_Status And 3)
+            Return sEngStatusArray(fdh_Status And 3)
         End If
     End Function
 
@@ -642,7 +642,7 @@ Public Class MBusProtocol
         If nIndex < _RecordCount Then
             ' Bit 7 is the extension flag, so the mask leaves the 7-bit VIF code.
             Select Case vif_array(nIndex) And VIF_MANUFACTURER_SPECIFIC
-                Case VIF_PLANE_TEXT
+                Case VIF_PLAIN_TEXT
                     Return "---"        'VIF = 7C, VIFE = 15: String lungo (4 byte) testo basato su ISO 646
 
                 Case VIF_LINEAR_EXTENSION_1

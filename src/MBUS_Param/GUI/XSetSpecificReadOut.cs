@@ -99,8 +99,8 @@ namespace MBUS_Param.GUI
 			char da1=(char)0;
 			char da2=(char)0;
 			char da3=(char)0;
-			char datablock2=(char)0;
-			char datablock3=(char)0;
+			char da4=(char)0;
+			char da5=(char)0;
 			
 			if(cb_Param_Identification.Checked) 
 			{
@@ -222,15 +222,15 @@ namespace MBUS_Param.GUI
 			}
 			
 			//dataBlock4
-			datablock2=getCheckBoxData(typeEnum.S4);
+			da4=getCheckBoxData(typeEnum.S4);
 			//dataBlock5
-			datablock3=getCheckBoxData(typeEnum.S5);
+			da5=getCheckBoxData(typeEnum.S5);
 			try {
 				// String.Empty goes first so that + joins the chars into a string. Char + char
 				// alone would add them as numbers.
 				specificReadout.SData=String.Empty + protocolSpec +
-					da1 + da2 + da3 + datablock2 +
-					datablock3;
+					da1 + da2 + da3 + da4 +
+					da5;
 				return true;
 			} catch (Exception ex) {
 				System.Windows.Forms.MessageBox.Show(ex.Message);
@@ -777,13 +777,13 @@ namespace MBUS_Param.GUI
 				cb.Checked=false;
 			}
 			// Counts the groups that compete for data blocks 1 to 3 in action().
-			int sel_3Phasen=0;
+			int selectedGroups=0;
 			
-			if(getChecked(typeEnum.WIRK_IMPORT)) {sel_3Phasen++;}
-			if(getChecked(typeEnum.WIRK_EXPORT)) {sel_3Phasen++;}
-			if(getChecked(typeEnum.BLIND_IMPORT)) {sel_3Phasen++;}
-			if(getChecked(typeEnum.BLIND_EXPORT)) {sel_3Phasen++;}
-			if(getChecked(typeEnum.AKTUELLE_WIRK_BLIND)) {sel_3Phasen++;}
+			if(getChecked(typeEnum.WIRK_IMPORT)) {selectedGroups++;}
+			if(getChecked(typeEnum.WIRK_EXPORT)) {selectedGroups++;}
+			if(getChecked(typeEnum.BLIND_IMPORT)) {selectedGroups++;}
+			if(getChecked(typeEnum.BLIND_EXPORT)) {selectedGroups++;}
+			if(getChecked(typeEnum.AKTUELLE_WIRK_BLIND)) {selectedGroups++;}
 			
 			int auslesetyp=cb_AusleseType.SelectedIndex;
 			
@@ -799,7 +799,7 @@ namespace MBUS_Param.GUI
 			}
 			// With three groups in use, every empty group is disabled so that no fourth can be
 			// picked.
-			if(sel_3Phasen>=3)
+			if(selectedGroups>=3)
 			{
 				if(!getChecked(typeEnum.WIRK_IMPORT))
 				{
