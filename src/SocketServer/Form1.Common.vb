@@ -197,8 +197,6 @@ Partial Public Class Form1
             If (PathXml = "") Or (Not Directory.Exists(PathXml)) Then
                 MsgBox(myMsg.GetString(39), MsgBoxStyle.Critical)
                 Application.Exit()
-                ' Application.Exit does not stop this handler, so Exit Sub is needed to skip the
-                ' remaining setup.
                 Exit Sub
             End If
             customName = CStr(objRegistry.GetValue("Customer"))

@@ -30,41 +30,24 @@ Partial Public Class Form1
 #Region " Grouped Code Panel "
 	'Config Panel State Flags
 	Private nCPanelState As Integer
-	''' <summary>
-	''' nCPanelState is a plain Integer, so the compiler accepts any value. Only assign one of these
-	''' three constants so that checks against them stay exhaustive.
-	''' </summary>
 	Private Const CPANEL_NEW As Integer = 0
 	Private Const CPANEL_ADD As Integer = 1
 	Private Const CPANEL_CHANGE As Integer = 2
 
 	'Reading Panel State Flags
 	Private nRPanelState As Integer
-	''' <summary>
-	''' nRPanelState follows the same rule: it should only hold RPANEL_READY or RPANEL_RUNNING.
-	''' </summary>
 	Private Const RPANEL_READY As Integer = 0
 	Private Const RPANEL_RUNNING As Integer = 1
 
 	'XML actions
 	Private Const XML_REMOVE As Integer = 0
-	''' <summary>
-	''' These action codes must stay distinct from each other. They are compared only by value, not
-	''' by type.
-	''' </summary>
 	Private Const XML_ADD As Integer = 1
 	Private Const XML_CHANGE As Integer = 2
 
 	'Reset Energy Types
 	Private Const RST_ACTIVE As Integer = 0
-	''' <summary>
-	''' RST_ACTIVE and RST_REACTIVE select the energy type to reset, and their values must stay
-	''' distinct.
-	''' </summary>
 	Private Const RST_REACTIVE As Integer = 1
-	''' <summary>
-	''' MAX_PROFILES is declared in this group but is not an energy reset type.
-	''' </summary>
+
 	Private Const MAX_PROFILES As Integer = 8
 #End Region
 
@@ -79,11 +62,6 @@ Partial Public Class Form1
 
 	'DataBase column names, reference to hash table
 	Private sStorageHeaders(MAX_PROFILES) As String
-	''' <summary>
-	''' Hashtable stores keys and values as Object, so nothing is type-checked when entries are
-	''' added. Casts on read fail at run time if a wrong type was stored. A missing key returns
-	''' Nothing instead of throwing.
-	''' </summary>
 	Private myHashStorage As New Hashtable()
 #End Region
 
@@ -102,11 +80,6 @@ Partial Public Class Form1
 
 	' Testing data
 	Private nTestPolls As Integer
-	''' <summary>
-	''' The test counters are plain Integer fields with no overflow check. They throw
-	''' OverflowException only after Integer.MaxValue increments under the default checked
-	''' arithmetic.
-	''' </summary>
 	Private nTestNoAnswer As Integer
 	Private nTestDataLink As Integer
 	Private nTestOthers As Integer
@@ -125,32 +98,20 @@ Partial Public Class Form1
 	''' </summary>
 	<STAThread()> _
 	Shared Sub Main()
-		' STAThread is required here: Windows Forms dialogs such as FolderBrowserDialog, plus the
-		' clipboard and drag-and-drop, need a single-threaded apartment and can fail without it.
-		' Application.Run blocks until the form closes.
 		Application.Run(New Form1())
 	End Sub
 
 	Public Sub New()
-		' In Visual Basic the base constructor call must be the first statement.
-		' InitializeComponent follows it, so no control exists before that call, and the
-		' WithEvents handlers are hooked only as it assigns each field.
 		MyBase.New()
 		InitializeComponent()
 	End Sub
 
-	''' <summary>
-	''' disposing is False when this runs from the finalizer. Managed members such as components
-	''' must then be left alone, which is why they are only disposed inside the If.
-	''' </summary>
 	Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
 		If disposing Then
 			If Not (components Is Nothing) Then
 				components.Dispose()
 			End If
 		End If
-		' The base class is called last so the form's own container is released before the base
-		' disposes the form's handle and controls.
 		MyBase.Dispose(disposing)
 	End Sub
 
@@ -158,12 +119,6 @@ Partial Public Class Form1
 
 	Friend WithEvents lstStatus As System.Windows.Forms.ListBox
 
-	''' <summary>
-	''' This Windows Forms timer ticks on the UI thread, so its handler may touch controls directly.
-	''' The System.Timers.Timer fields (reading and storage timers) raise Elapsed on a thread-pool
-	''' thread unless SynchronizingObject is set, so their handlers must marshal to the UI thread
-	''' with Invoke before touching any control.
-	''' </summary>
 	Friend WithEvents Timer1 As System.Windows.Forms.Timer
 	Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
 	Friend WithEvents tabMonitor As System.Windows.Forms.TabPage

@@ -226,8 +226,6 @@ namespace MBUS_Param.GUI
 			//dataBlock5
 			da5=getCheckBoxData(typeEnum.S5);
 			try {
-				// String.Empty goes first so that + joins the chars into a string. Char + char
-				// alone would add them as numbers.
 				specificReadout.SData=String.Empty + protocolSpec +
 					da1 + da2 + da3 + da4 +
 					da5;
@@ -771,8 +769,6 @@ namespace MBUS_Param.GUI
 			if(byteLength > 240)
 			{
 				System.Windows.Forms.MessageBox.Show(MBUS_Param.Logik.Language.getText(34));
-				// The cast holds because the designer attaches this handler only to CheckBox
-				// controls.
 				CheckBox cb=(CheckBox)sender;
 				cb.Checked=false;
 			}
@@ -1431,7 +1427,6 @@ namespace MBUS_Param.GUI
 		{
 			FileStream file = new FileStream("specificReadout.dav", FileMode.Create);   
 			StreamWriter dr = new StreamWriter(file);
-			// Boolean is written as "True" or "False", which Boolean.Parse reads back.
 			dr.WriteLine(cb_Param_Identification.Checked);
 			dr.WriteLine(cb_Wirk_Import_T1_L1.Checked);
 			dr.WriteLine(cb_Wirk_Import_T1_L2.Checked);
@@ -1496,7 +1491,6 @@ namespace MBUS_Param.GUI
 			dr.WriteLine(cb_Aktuelle_Netzfrequenz.Checked);
 			
 			dr.Flush();
-			// Closing the writer also closes the FileStream beneath it.
 			dr.Close();
 		}
 		/// <summary>
