@@ -24,45 +24,45 @@ namespace MBUS_Param.GUI
 			
 			this.Text="";
 			 
-			l_AusleseTyp.Text = MBUS_Param.Logik.Language.getText(180);
-			cb_AusleseType.Items.Add(MBUS_Param.Logik.Language.getText(181));
-			cb_AusleseType.Items.Add(MBUS_Param.Logik.Language.getText(182));
-			cb_AusleseType.Items.Add(MBUS_Param.Logik.Language.getText(183));
-			cb_AusleseType.Items.Add(MBUS_Param.Logik.Language.getText(184));
+			l_AusleseTyp.Text = Language.getText(180);
+			cb_AusleseType.Items.Add(Language.getText(181));
+			cb_AusleseType.Items.Add(Language.getText(182));
+			cb_AusleseType.Items.Add(Language.getText(183));
+			cb_AusleseType.Items.Add(Language.getText(184));
 			// Setting the index fires cb_AusleseType_SelectedIndexChanged (wired in
 			// InitializeComponent). That clears every checkbox and applies the enable pattern of
 			// type 0.
 			cb_AusleseType.SelectedIndex = 0;
 			
-			gb1.Text = MBUS_Param.Logik.Language.getText(153);
-			gb2.Text = MBUS_Param.Logik.Language.getText(154);
+			gb1.Text = Language.getText(153);
+			gb2.Text = Language.getText(154);
 			
-			l_Parameter_Identification.Text = MBUS_Param.Logik.Language.getText(155);
-			l_Wirk_Import_T1.Text = MBUS_Param.Logik.Language.getText(156);
-			l_Wirk_Import_T2.Text = MBUS_Param.Logik.Language.getText(157);
-			l_Wirk_Export_T1.Text = MBUS_Param.Logik.Language.getText(158);
-			l_Wirk_Export_T2.Text = MBUS_Param.Logik.Language.getText(159);
-			l_Blind_Import_T1.Text = MBUS_Param.Logik.Language.getText(160);
-			l_Blind_Import_T2.Text = MBUS_Param.Logik.Language.getText(161);
-			l_Blind_Export_T1.Text = MBUS_Param.Logik.Language.getText(162);
-			l_Blind_Export_T2.Text = MBUS_Param.Logik.Language.getText(163);
-			l_Aktuelle_Wirk.Text = MBUS_Param.Logik.Language.getText(164);
-			l_Aktuelle_Blind.Text = MBUS_Param.Logik.Language.getText(165);
-			l_Mom_Aktueller_Tarif.Text = MBUS_Param.Logik.Language.getText(166);
-			l_Status_Byte.Text = MBUS_Param.Logik.Language.getText(167);
-			lL1.Text = MBUS_Param.Logik.Language.getText(168);
-			lL2.Text = MBUS_Param.Logik.Language.getText(169);
-			lL3.Text = MBUS_Param.Logik.Language.getText(170);
-			lTotal.Text = MBUS_Param.Logik.Language.getText(171);
-			lTotal2.Text = MBUS_Param.Logik.Language.getText(171);
-			l_Aktuelle_Schein.Text = MBUS_Param.Logik.Language.getText(175);
-			l_Aktuelle_Spannung.Text = MBUS_Param.Logik.Language.getText(176);
-			l_Aktueller_Strom.Text = MBUS_Param.Logik.Language.getText(177);
-			l_Aktueller_Formfaktor.Text = MBUS_Param.Logik.Language.getText(178);
-			l_Aktuelle_Netzfrequenz.Text = MBUS_Param.Logik.Language.getText(179);
+			l_Parameter_Identification.Text = Language.getText(155);
+			l_Wirk_Import_T1.Text = Language.getText(156);
+			l_Wirk_Import_T2.Text = Language.getText(157);
+			l_Wirk_Export_T1.Text = Language.getText(158);
+			l_Wirk_Export_T2.Text = Language.getText(159);
+			l_Blind_Import_T1.Text = Language.getText(160);
+			l_Blind_Import_T2.Text = Language.getText(161);
+			l_Blind_Export_T1.Text = Language.getText(162);
+			l_Blind_Export_T2.Text = Language.getText(163);
+			l_Aktuelle_Wirk.Text = Language.getText(164);
+			l_Aktuelle_Blind.Text = Language.getText(165);
+			l_Mom_Aktueller_Tarif.Text = Language.getText(166);
+			l_Status_Byte.Text = Language.getText(167);
+			lL1.Text = Language.getText(168);
+			lL2.Text = Language.getText(169);
+			lL3.Text = Language.getText(170);
+			lTotal.Text = Language.getText(171);
+			lTotal2.Text = Language.getText(171);
+			l_Aktuelle_Schein.Text = Language.getText(175);
+			l_Aktuelle_Spannung.Text = Language.getText(176);
+			l_Aktueller_Strom.Text = Language.getText(177);
+			l_Aktueller_Formfaktor.Text = Language.getText(178);
+			l_Aktuelle_Netzfrequenz.Text = Language.getText(179);
 			
-			l_Wirk_Import_Total.Text = MBUS_Param.Logik.Language.getText(172);
-			l_Blind_Import_Total.Text = MBUS_Param.Logik.Language.getText(173);
+			l_Wirk_Import_Total.Text = Language.getText(172);
+			l_Blind_Import_Total.Text = Language.getText(173);
 			
 			
 			// Must run after SelectedIndex is set, or the index change would clear the boxes just
@@ -104,12 +104,12 @@ namespace MBUS_Param.GUI
 			
 			if(cb_Param_Identification.Checked) 
 			{
-				unchecked{protocolSpec+=(char)1;}
+				protocolSpec+=(char)1;
 			}
 			/////////////////////////////////Nur Zählerauslese
 			if(cb_Status_Byte.Checked) 
 			{
-				unchecked{protocolSpec+=(char)2;}
+				protocolSpec+=(char)2;
 			}
 			/////////////////////////////////
 			bool blind_export_selected=false;
@@ -117,27 +117,27 @@ namespace MBUS_Param.GUI
 			// instead. Example: only Blind_Import_T1_L1 checked gives spec 0x04 and block 1 0x01.
 			if(getChecked(typeEnum.WIRK_IMPORT)) 
 			{
-				unchecked{protocolSpec+=(char)0;}
+				protocolSpec+=(char)0;
 			}
 			else
 			{
-				unchecked{protocolSpec+=(char)4;}
+				protocolSpec+=(char)4;
 			}
 			// Wirk export has first claim on block 2. Bits 8 or 0x10 move blind import or blind
 			// export into block 2 only when wirk export is empty.
 			if(getChecked(typeEnum.WIRK_EXPORT)) 
 			{
-				unchecked{protocolSpec+=(char)0;}
+				protocolSpec+=(char)0;
 			}
 			else if(getChecked(typeEnum.BLIND_IMPORT) && getChecked(typeEnum.WIRK_IMPORT))
 			{
 				// Bit 8 is set only when both import groups are chosen. Block 1 then holds wirk
 				// import, so blind import needs block 2.
-				unchecked{protocolSpec+=(char)8;}
+				protocolSpec+=(char)8;
 			}
 			else if(getChecked(typeEnum.BLIND_EXPORT))
 			{
-				unchecked{protocolSpec+=(char)0x10;}
+				protocolSpec+=(char)0x10;
 				// Remembers that blind export already sits in block 2, so the 0x40 branch below
 				// does not report it a second time in block 3.
 				blind_export_selected=true;
@@ -147,11 +147,11 @@ namespace MBUS_Param.GUI
 			// import and wirk export, then blind export.
 			if(getChecked(typeEnum.AKTUELLE_SCHEIN))
 			{
-				unchecked{protocolSpec+=(char)0x80;}
+				protocolSpec+=(char)0x80;
 			}
 			else if(getChecked(typeEnum.AKTUELLE_WIRK_BLIND))
 			{
-				unchecked{protocolSpec+=(char)0x00;}
+				protocolSpec+=(char)0x00;
 			}
 			else if(getChecked(typeEnum.BLIND_IMPORT) &&
 			        getChecked(typeEnum.WIRK_IMPORT) &&
@@ -159,11 +159,11 @@ namespace MBUS_Param.GUI
 			{
 				// All three of wirk import, wirk export and blind import are chosen. Blocks 1 and
 				// 2 are full, so blind import moves to block 3.
-				unchecked{protocolSpec+=(char)0x20;}
+				protocolSpec+=(char)0x20;
 			}
 			else if(getChecked(typeEnum.BLIND_EXPORT) && !blind_export_selected)
 			{
-				unchecked{protocolSpec+=(char)0x40;}
+				protocolSpec+=(char)0x40;
 			}
 			//dataBlock1
 			if((protocolSpec & 4) == 0x04)
@@ -402,213 +402,213 @@ namespace MBUS_Param.GUI
 				case typeEnum.WIRK_IMPORT:
 					if(cb_Wirk_Import_T1_L1.Checked)
 					{
-						unchecked{value+=(char)1;}
+						value+=(char)1;
 					}
 					if(cb_Wirk_Import_T1_L2.Checked)
 					{
-						unchecked{value+=(char)2;}
+						value+=(char)2;
 					}
 					if(cb_Wirk_Import_T1_L3.Checked)
 					{
-						unchecked{value+=(char)4;}
+						value+=(char)4;
 					}
 					if(cb_Wirk_Import_T1_Total.Checked)
 					{
-						unchecked{value+=(char)8;}
+						value+=(char)8;
 					}
 					if(cb_Wirk_Import_T2_L1.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Wirk_Import_T2_L2.Checked)
 					{
-						unchecked{value+=(char)0x20;}
+						value+=(char)0x20;
 					}
 					if(cb_Wirk_Import_T2_L3.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					if(cb_Wirk_Import_T2_Total.Checked)
 					{
-						unchecked{value+=(char)0x80;}
+						value+=(char)0x80;
 					}
 					break;
 					
 				case typeEnum.WIRK_EXPORT:
 					if(cb_Wirk_Export_T1_L1.Checked)
 					{
-						unchecked{value+=(char)1;}
+						value+=(char)1;
 					}
 					if(cb_Wirk_Export_T1_L2.Checked)
 					{
-						unchecked{value+=(char)2;}
+						value+=(char)2;
 					}
 					if(cb_Wirk_Export_T1_L3.Checked)
 					{
-						unchecked{value+=(char)4;}
+						value+=(char)4;
 					}
 					if(cb_Wirk_Export_T1_Total.Checked)
 					{
-						unchecked{value+=(char)8;}
+						value+=(char)8;
 					}
 					if(cb_Wirk_Export_T2_L1.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Wirk_Export_T2_L2.Checked)
 					{
-						unchecked{value+=(char)0x20;}
+						value+=(char)0x20;
 					}
 					if(cb_Wirk_Export_T2_L3.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					if(cb_Wirk_Export_T2_Total.Checked)
 					{
-						unchecked{value+=(char)0x80;}
+						value+=(char)0x80;
 					}
 					break;
 					
 				case typeEnum.BLIND_IMPORT:
 					if(cb_Blind_Import_T1_L1.Checked)
 					{
-						unchecked{value+=(char)1;}
+						value+=(char)1;
 					}
 					if(cb_Blind_Import_T1_L2.Checked)
 					{
-						unchecked{value+=(char)2;}
+						value+=(char)2;
 					}
 					if(cb_Blind_Import_T1_L3.Checked)
 					{
-						unchecked{value+=(char)4;}
+						value+=(char)4;
 					}
 					if(cb_Blind_Import_T1_Total.Checked)
 					{
-						unchecked{value+=(char)8;}
+						value+=(char)8;
 					}
 					if(cb_Blind_Import_T2_L1.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Blind_Import_T2_L2.Checked)
 					{
-						unchecked{value+=(char)0x20;}
+						value+=(char)0x20;
 					}
 					if(cb_Blind_Import_T2_L3.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					if(cb_Blind_Import_T2_Total.Checked)
 					{
-						unchecked{value+=(char)0x80;}
+						value+=(char)0x80;
 					}
 					break;
 					
 				case typeEnum.BLIND_EXPORT:
 					if(cb_Blind_Export_T1_L1.Checked)
 					{
-						unchecked{value+=(char)1;}
+						value+=(char)1;
 					}
 					if(cb_Blind_Export_T1_L2.Checked)
 					{
-						unchecked{value+=(char)2;}
+						value+=(char)2;
 					}
 					if(cb_Blind_Export_T1_L3.Checked)
 					{
-						unchecked{value+=(char)4;}
+						value+=(char)4;
 					}
 					if(cb_Blind_Export_T1_Total.Checked)
 					{
-						unchecked{value+=(char)8;}
+						value+=(char)8;
 					}
 					if(cb_Blind_Export_T2_L1.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Blind_Export_T2_L2.Checked)
 					{
-						unchecked{value+=(char)0x20;}
+						value+=(char)0x20;
 					}
 					if(cb_Blind_Export_T2_L3.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					if(cb_Blind_Export_T2_Total.Checked)
 					{
-						unchecked{value+=(char)0x80;}
+						value+=(char)0x80;
 					}
 					break;
 					
 				case typeEnum.AKTUELLE_WIRK_BLIND:
 					if(cb_Aktuelle_Wirk_L1.Checked)
 					{
-						unchecked{value+=(char)1;}
+						value+=(char)1;
 					}
 					if(cb_Aktuelle_Wirk_L2.Checked)
 					{
-						unchecked{value+=(char)2;}
+						value+=(char)2;
 					}
 					if(cb_Aktuelle_Wirk_L3.Checked)
 					{
-						unchecked{value+=(char)4;}
+						value+=(char)4;
 					}
 					if(cb_Aktuelle_Wirk_Total.Checked)
 					{
-						unchecked{value+=(char)8;}
+						value+=(char)8;
 					}
 					if(cb_Aktuelle_Blind_L1.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Aktuelle_Blind_L2.Checked)
 					{
-						unchecked{value+=(char)0x20;}
+						value+=(char)0x20;
 					}
 					if(cb_Aktuelle_Blind_L3.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					if(cb_Aktuelle_Blind_Total.Checked)
 					{
-						unchecked{value+=(char)0x80;}
+						value+=(char)0x80;
 					}
 					break;
 					
 				case typeEnum.AKTULLE_BLIND:
 					if(cb_Aktuelle_Blind_L1.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Aktuelle_Blind_L2.Checked)
 					{
-						unchecked{value+=(char)0x20;}
+						value+=(char)0x20;
 					}
 					if(cb_Aktuelle_Blind_L3.Checked)
 					{
-						unchecked{value+=(char)0x30;}
+						value+=(char)0x30;
 					}
 					if(cb_Aktuelle_Blind_Total.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					break;
 					
 				case typeEnum.AKTUELLE_SCHEIN:
 					if(cb_Aktuelle_Schein_L1.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Aktuelle_Schein_L2.Checked)
 					{
-						unchecked{value+=(char)0x20;}
+						value+=(char)0x20;
 					}
 					if(cb_Aktuelle_Schein_L3.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					if(cb_Aktuelle_Schein_Total.Checked)
 					{
-						unchecked{value+=(char)0x80;}
+						value+=(char)0x80;
 					}
 					break;
 					
@@ -617,32 +617,32 @@ namespace MBUS_Param.GUI
 					// enabled, and it sets that bit.
 					if(cb_Aktuelle_Spannung_L1.Checked || cb_Aktuelle_Spannung_Total.Checked)
 					{
-						unchecked{value+=(char)1;}
+						value+=(char)1;
 					}
 					if(cb_Aktuelle_Spannung_L2.Checked)
 					{
-						unchecked{value+=(char)2;}
+						value+=(char)2;
 					}
 					if(cb_Aktuelle_Spannung_L3.Checked)
 					{
-						unchecked{value+=(char)4;}
+						value+=(char)4;
 					}
 					// Bit 0x20 is never set in this block.
 					if(cb_Wirk_Import_Total.Checked)
 					{
-						unchecked{value+=(char)0x08;}
+						value+=(char)0x08;
 					}
 					if(cb_Blind_Import_Total.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Aktuelle_Netzfrequenz.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					if(cb_Mom_Aktueller_Tarif.Checked)
 					{
-						unchecked{value+=(char)0x80;}
+						value+=(char)0x80;
 					}
 					break;
 					
@@ -650,35 +650,35 @@ namespace MBUS_Param.GUI
 					// Current takes the low nibble, form factor the high nibble.
 					if(cb_Aktueller_Strom_L1.Checked)
 					{
-						unchecked{value+=(char)1;}
+						value+=(char)1;
 					}
 					if(cb_Aktueller_Strom_L2.Checked)
 					{
-						unchecked{value+=(char)2;}
+						value+=(char)2;
 					}
 					if(cb_Aktueller_Strom_L3.Checked)
 					{
-						unchecked{value+=(char)4;}
+						value+=(char)4;
 					}
 					if(cb_Aktueller_Strom_Total.Checked)
 					{
-						unchecked{value+=(char)8;}
+						value+=(char)8;
 					}
 					if(cb_Aktueller_Formfaktor_L1.Checked)
 					{
-						unchecked{value+=(char)0x10;}
+						value+=(char)0x10;
 					}
 					if(cb_Aktueller_Formfaktor_L2.Checked)
 					{
-						unchecked{value+=(char)0x20;}
+						value+=(char)0x20;
 					}
 					if(cb_Aktueller_Formfaktor_L3.Checked)
 					{
-						unchecked{value+=(char)0x40;}
+						value+=(char)0x40;
 					}
 					if(cb_Aktueller_Formfaktor_Total.Checked)
 					{
-						unchecked{value+=(char)0x80;}
+						value+=(char)0x80;
 					}
 					break;
 			}
@@ -768,7 +768,7 @@ namespace MBUS_Param.GUI
 			//maximal 240 Bytes
 			if(byteLength > 240)
 			{
-				System.Windows.Forms.MessageBox.Show(MBUS_Param.Logik.Language.getText(34));
+				System.Windows.Forms.MessageBox.Show(Language.getText(34));
 				CheckBox cb=(CheckBox)sender;
 				cb.Checked=false;
 			}
