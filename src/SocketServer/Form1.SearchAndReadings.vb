@@ -339,7 +339,7 @@ Namespace SocketServer
                     MsgBox(myMsg.GetString(20), MsgBoxStyle.Critical)
                     Exit Sub
                 End If
-                ' The same button starts and stops repetition; nRPanelState 1 means a repeat is
+                ' The same button starts and stops repetition; RPANEL_RUNNING means a repeat is
                 ' running.
                 If nRPanelState = RPANEL_READY Then
                     SetRPanelControls(False)
